@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" Inherits="BloodBank_EnterWholeBloodBagSeperation" CodeFile="EnterWholeBloodBagSeperation.aspx.vb" %>
+<%@ Page Language="VB" AutoEventWireup="false" Inherits="BloodBank_EnterWholeBloodBagSeperation" CodeBehind="EnterWholeBloodBagSeperation.aspx.vb" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 <html xmlns="http://www.w3.org/1999/xhtml">
@@ -44,7 +44,7 @@
         <div id="divMsg" class="breadcrumb" style="text-align: center;">
         </div>
     </div>
-    <asp:UpdatePanel ID="UPDpanel" runat="server" style="width: 100%; height: 100%; box-sizing: border-box;">
+    <asp:UpdatePanel ID="UPDpanel" runat="server">
         <ContentTemplate>
                 <input type="hidden" id="hidDonorId" runat="server" />
             <div class="ConatainerDiv" style="height: 100%; width: 100%;">
