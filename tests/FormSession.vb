@@ -60,14 +60,14 @@ Public Class FormSession
         Return m.Groups(1).Value
     End Function
 
-    ' The values of the inputs with that id, or whose id ends in "_" & idEnd (one per grid row for a row's field).
-    Public Function Values(idEnd As String) As List(Of String)
-        Return (From m As Match In Regex.Matches(Html, "<input\b[^>]*\bid=""(?:[^""]*_)?" & idEnd & """[^>]*>")
+    ' The values of the inputs named nameEnd or whose name ends in "$" & nameEnd (one per grid row for a row's field).
+    Public Function Values(nameEnd As String) As List(Of String)
+        Return (From m As Match In Regex.Matches(Html, "<input\b[^>]*\bname=""(?:[^""]*\$)?" & nameEnd & """[^>]*>")
                 Select If(Attr(m.Value, "value"), "")).ToList()
     End Function
 
-    Public Function Value(idEnd As String) As String
-        Return Values(idEnd).Single()
+    Public Function Value(nameEnd As String) As String
+        Return Values(nameEnd).Single()
     End Function
 
     ' The messages of the ShowError calls that the page registered.
@@ -100,4 +100,24 @@ Public Module Db
     Public Sub Execute(sql As String, ParamArray pairs() As Object)
         Query(sql, pairs)
     End Sub
+End Module
+
+Public Module Rows
+    ' The footer's fields for a platelets row, as the pickers and the user fill them.
+    Public Function Platelets(bagNo As String, Optional volume As String = "60") As Dictionary(Of String, String)
+        Return New Dictionary(Of String, String) From {
+            {"txtComponentName", "Platelets"}, {"txtComponentNamehideList", "PLT"}, {"hidExpiryDayVal", "5"},
+            {"txtComponentBagNo", bagNo}, {"txtComponentBloodVolume", volume}, {"txtBloodPer", "13"},
+            {"txtComponentExpiryDate", Date.Today.AddDays(5).ToString("dd/MM/yyyy")}, {"txtSegmentNo", "SG1"},
+            {"txtComponentRack", "101"}, {"hidComponentRack", "RK1"}, {"txtComponentRemarks", "clear"}}
+    End Function
+
+    ' The footer's fields for a packed RBC row.
+    Public Function PackedRbc(bagNo As String) As Dictionary(Of String, String)
+        Dim fields = Platelets(bagNo, "250")
+        fields("txtComponentName") = "RBC" : fields("txtComponentNamehideList") = "RBC" : fields("hidExpiryDayVal") = "42"
+        fields("txtTypeName") = "Packed" : fields("txtTypeNamehideList") = "PRBC" : fields("txtBloodPer") = "55"
+        fields("txtComponentExpiryDate") = Date.Today.AddDays(42).ToString("dd/MM/yyyy")
+        Return fields
+    End Function
 End Module
