@@ -10,6 +10,10 @@
     <link href="../CSS/EMRPatientRecord.css" rel="stylesheet" type="text/css" />
 
     <link href="../jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css" rel="stylesheet" />
+    <script src="../scripts/jquery-latest.min.js" type="text/javascript"></script>
+    <script src="../scripts/jquery-ui-latest.js" type="text/javascript"></script>
+    <script src="../scripts/jquery-ui-1.10.0.custom.min.js" type="text/javascript"></script>
+    <script src="../scripts/EnterWholeBloodBagSeperation.js" type="text/javascript"></script>
 
     <script type="text/javascript">
         function OkClientClick() {
@@ -35,9 +39,6 @@
     <form id="form1" runat="server">
     <asp:ScriptManager ID="ScriptManager1" runat="server">
     </asp:ScriptManager>
-    <script src="../scripts/jquery-latest.min.js" type="text/javascript"></script>
-    <script src="../scripts/jquery-ui-latest.js" type="text/javascript"></script>
-    <script src="../scripts/jquery-ui-1.10.0.custom.min.js" type="text/javascript"></script>
     <div id="UserMessageDiv" style="background-color: #fbf7f7; margin-top: 1%; vertical-align: middle; height: 5%; box-sizing: border-box; font-family: verdana; letter-spacing: 1px;
         display: none; text-align: center; width: 75%; margin-left: 10%; border: 2px ridge #D5D3D4;
         -moz-border-radius: 4px;">
