@@ -18,6 +18,17 @@ Namespace Cylaza.Mediware.CAS.Core
             "LEFT JOIN rack r ON r.rk_code = d.bcsd_rack " &
             "WHERE h.bcsh_stock_id = @StockID AND h.bcsh_ho_code = @HoCode AND h.bcsh_active ORDER BY 1"
 
+        ' The footer's picker lists: their entries' code, name and (for a component) expiry days.
+        Private Shared ReadOnly LookupListSql As New Dictionary(Of String, String) From {
+            {"component", "SELECT bc_code AS ""Code"", bc_name AS ""Name"", bc_expiry_days AS ""Days"" FROM blood_component"},
+            {"type", "SELECT rt_code AS ""Code"", rt_name AS ""Name"", 0 AS ""Days"" FROM rbc_type"},
+            {"rack", "SELECT rk_code AS ""Code"", rk_name AS ""Name"", 0 AS ""Days"" FROM rack"}}
+
+        ' The entries of a picker list (component, type or rack) whose name begins with strText.
+        Public Function GetSeperationLookupList(ByVal strList As String, ByVal strText As String) As DataTable
+            Return GetDataTable("SELECT * FROM (" & LookupListSql(strList) & ") l WHERE ""Name"" ILIKE @Text || '%' ORDER BY ""Name""", "Text", strText)
+        End Function
+
         Public Function GetDefaultLabTechnician(ByVal strUserCode As String) As DataTable
             Return GetDataTable("SELECT lt_code AS ""LT_CODE"", ltc_desc AS ""LTC_DESC"" FROM lab_technician WHERE ltc_user_code = @UserCode", "UserCode", strUserCode)
         End Function
