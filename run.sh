@@ -51,7 +51,7 @@ start() {
     database
     stop
     mkdir -p "$RUN"
-    MONO_IOMAP=all PATH="$ROOT/stubs:$PATH" setsid nohup fastcgi-mono-server4 /applications=/:"$ROOT/src/" \
+    PATH="$ROOT/stubs:$PATH" setsid nohup fastcgi-mono-server4 /applications=/:"$ROOT/src/" \
         /socket=tcp:127.0.0.1:$FCGI_PORT >"$RUN/fastcgi.log" 2>&1 &
     echo $! >"$RUN/fastcgi.pid"
     cat >"$RUN/nginx.conf" <<EOF
