@@ -81,6 +81,7 @@ Public Class SaveTests
     <Fact>
     Public Sub AnErrorInLoadingTheFormIsLogged()
         Dim form As New FormSession
+        form.OpenNewBag()
         Dim bag = "NOSUCHBAG" & Guid.NewGuid().ToString("N")
         form.Open("processcode=NOSUCHSTOCK&bagno=" & bag & "&LoadingForEditing=no&EditVal=")
         Dim log = IO.File.ReadAllText(IO.Path.Combine(AppContext.BaseDirectory, "../../../../src/App_Data/BloodBank.log"))
