@@ -80,14 +80,12 @@ function Choose(box, entry) {
     }
 }
 
-$(document).on('input', '[id$=txtComponentName], [id$=txtTypeName], [id$=txtComponentRack]', function () {
-    ShowDictionary(this);
-});
+$(document).on({
+    input: function () { ShowDictionary(this); },
+    blur: function () { $('#divDictionary').hide(); }
+}, '[id$=txtComponentName], [id$=txtTypeName], [id$=txtComponentRack]');
 $(document).on('mousedown', '#divDictionary div', function () {
     Choose($('#divDictionary').data('box'), $(this).data('entry'));
-    $('#divDictionary').hide();
-});
-$(document).on('blur', '[id$=txtComponentName], [id$=txtTypeName], [id$=txtComponentRack]', function () {
     $('#divDictionary').hide();
 });
 $(document).on('input', '[id$=txtComponentBloodVolume]', function () {
