@@ -304,7 +304,7 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
                         BloodBagValidation()
                         Exit Sub
                     End If
-                    objresult = objBloodBankBLL.ConfirmWhetherBagNumExists(CType(RepeaterItem.FindControl("txtComponentBagNo"), WebControls.TextBox).Text.Trim, "cb", "")
+                    objresult = objBloodBankBLL.ConfirmWhetherBagNumExists(CType(RepeaterItem.FindControl("txtComponentBagNo"), WebControls.TextBox).Text.Trim, "cb", Trim(hidStockID.Value))
                     If Len(objresult.ToString.Trim) > 0 Then
                         If objresult.ToString.Trim = "Y" Then
                             RunScript("ShowError('Warning','Entered bag number already exists');")

@@ -22,10 +22,11 @@ Public Class ComponentRowTests
     Public Sub AddingARowChecksEachField()
         Dim form As New FormSession
         Dim id = form.OpenNewBag()
+        Dim otherId = (New FormSession).OpenNewBag()
         Db.Execute("WITH h AS (INSERT INTO component_seperation_header (bcsh_stock_id, bcsh_ho_code, bcsh_processdate, bcsh_processby, bcsh_active) " &
                    "VALUES (@Id, 'HO1', CURRENT_DATE, 'LT01', TRUE) RETURNING bcsh_code) " &
                    "INSERT INTO component_seperation_detail (bcsd_header_code, bcsd_sort_order, bcsd_final_bag_no) SELECT bcsh_code, 1, @Bag FROM h",
-                   "Id", "S" & id, "Bag", "SAVED" & id)
+                   "Id", "S" & otherId, "Bag", "SAVED" & id)
         form.Post("imgAdd", Rows.Platelets("CB1" & id))
         Dim cases = {({"txtComponentName", ""}, "Component name cannot be blank"),
                      ({"txtComponentBagNo", ""}, "Bag number cannot be blank"),

@@ -71,11 +71,17 @@ Public Class SaveTests
         Assert.Equal("Rahul Menon", editing.Value("txtProcessedBy"))
         Assert.Equal({"CB1" & id, "CB2" & id}, editing.Values("hidBagNo"))
         Assert.Equal("130", editing.Value("hidTotalBloodUtrilized"))
+        editing.Post("ctl02$imgEdit")
+        editing.Post("imgAdd", New Dictionary(Of String, String) From {
+            {"txtComponentBloodVolume", "75"}, {"txtComponentBagNo", "CB2" & id}, {"txtBloodPer", "17"},
+            {"txtComponentExpiryDate", Date.Today.AddDays(5).ToString("dd/MM/yyyy")}})
+        Assert.Empty(editing.Errors())
         editing.Post("ctl01$imgDelete")
         editing.Post("imgAdd", Rows.Platelets("CB3" & id, "80"))
         editing.Post("btnRegistration")
         Assert.Contains("ShowSuccess();", editing.Html)
         Assert.Equal({"CB2" & id, "CB3" & id}, SavedRows(id).Rows.Cast(Of DataRow).Select(Function(r) r("bcsd_final_bag_no")))
+        Assert.Equal({"75", "80"}, SavedRows(id).Rows.Cast(Of DataRow).Select(Function(r) r("bcsd_volume").ToString()))
     End Sub
 
     <Fact>

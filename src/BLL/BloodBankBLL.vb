@@ -58,9 +58,10 @@ Namespace Cylaza.Mediware.CAS.Core
             Return GetDataTable(ComponentDetailsSql, "StockID", strStockID, "HoCode", strHoCode)
         End Function
 
-        ' "Y" when a component bag ("cb", the only kind the page asks for) with that number is saved, else "N".
+        ' "Y" when a component bag ("cb", the only kind the page asks for) with that number is saved for another stock than strFilter, else "N".
         Public Function ConfirmWhetherBagNumExists(ByVal strBagNo As String, ByVal strBagType As String, ByVal strFilter As String) As Object
-            Return GetScalar("SELECT CASE WHEN EXISTS (SELECT 1 FROM component_seperation_detail WHERE bcsd_final_bag_no = @BagNo) THEN 'Y' ELSE 'N' END", "BagNo", strBagNo)
+            Return GetScalar("SELECT CASE WHEN EXISTS (SELECT 1 FROM component_seperation_detail d JOIN component_seperation_header h ON h.bcsh_code = d.bcsd_header_code " &
+                "WHERE d.bcsd_final_bag_no = @BagNo AND h.bcsh_stock_id <> @StockID) THEN 'Y' ELSE 'N' END", "BagNo", strBagNo, "StockID", strFilter)
         End Function
 
         ' Saves the separation of one whole-blood bag in one transaction; with strEditVal it replaces the one saved for the stock.
