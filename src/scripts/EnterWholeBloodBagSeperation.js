@@ -55,7 +55,7 @@ function ShowDictionary(box) {
         $.each(entries, function (i, entry) {
             $('<div></div>').text(entry.Name).data('entry', entry).appendTo(list);
         });
-        list.toggle(entries.length > 0);
+        list.toggle(entries.length > 0 && document.activeElement == box);
     });
 }
 
@@ -97,6 +97,12 @@ $(document).on('click', '[id$=imgAdd]', function () {
 $(document).on('click', '#btnRegClose', function () {
     window.close();
 });
+// Called by ASP.NET AJAX after each load and partial load: what the server's scripts naming #rptItemSelection_txtTypeName
+// would do, with RBC in the footer Type is enabled and mandatory.
+function pageLoad() {
+    if ($.trim(Footer('txtComponentName').val()).toUpperCase() == 'RBC')
+        Footer('txtTypeName').removeAttr('disabled').addClass('Mandatory').attr('placeholder', 'Type').css('color', 'black');
+}
 $(function () {
     Sys.WebForms.PageRequestManager.getInstance().add_beginRequest(function () {
         $('#UserMessageDiv').hide();
