@@ -63,6 +63,7 @@ http {
     client_body_temp_path $RUN; fastcgi_temp_path $RUN; proxy_temp_path $RUN; uwsgi_temp_path $RUN; scgi_temp_path $RUN;
     client_body_buffer_size 4m;
     fastcgi_buffering off;
+    charset utf-8;
     server {
         listen 127.0.0.1:$PORT;
         root $ROOT/src;
@@ -86,8 +87,13 @@ EOF
 }
 
 stop() {
+    local pids
+    pids=$(cat "$RUN"/*.pid 2>/dev/null || true)
     [ -f "$RUN/nginx.pid" ] && nginx -c "$RUN/nginx.conf" -s stop 2>/dev/null || true
     [ -f "$RUN/fastcgi.pid" ] && kill -- -"$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true
+    for pid in $pids; do
+        while kill -0 "$pid" 2>/dev/null; do sleep 0.2; done  # until it has ended and freed its port
+    done
     rm -f "$RUN/nginx.pid" "$RUN/fastcgi.pid"
 }
 
