@@ -57,9 +57,7 @@ Public Class ComponentRowTests
         form.Post("ctl02$imgEdit")
         Assert.Equal("CB2" & id, form.Value("txtComponentBagNo"))
         Assert.Equal("100", form.Value("txtComponentBloodVolume"))
-        form.Post("imgAdd", New Dictionary(Of String, String) From {
-            {"txtComponentBloodVolume", "90"}, {"txtComponentBagNo", "CB2" & id}, {"txtBloodPer", "20"},
-            {"txtComponentExpiryDate", Date.Today.AddDays(5).ToString("dd/MM/yyyy")}})
+        form.Post("imgAdd", Rows.EditedPlatelets("CB2" & id, "90", "20"))
         Assert.Equal({"CB1" & id, "CB2" & id}, form.Values("hidBagNo"))
         Assert.Equal({"60", "90"}, form.Values("hidComponentBloodVolume"))
         Assert.Equal({"0", "1"}, form.Values("hidEdited"))

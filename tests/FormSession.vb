@@ -112,6 +112,14 @@ Public Module Rows
             {"txtComponentRack", "101"}, {"hidComponentRack", "RK1"}, {"txtComponentRemarks", "clear"}}
     End Function
 
+    ' The footer's fields a browser posts on OK after Edit of a platelets row given a new volume: the OK click enables
+    ' the disabled bag number, blood % and expiry boxes, so these go too.
+    Public Function EditedPlatelets(bagNo As String, volume As String, bloodPer As String) As Dictionary(Of String, String)
+        Return New Dictionary(Of String, String) From {
+            {"txtComponentBloodVolume", volume}, {"txtComponentBagNo", bagNo}, {"txtBloodPer", bloodPer},
+            {"txtComponentExpiryDate", Date.Today.AddDays(5).ToString("dd/MM/yyyy")}}
+    End Function
+
     ' The footer's fields for a packed RBC row.
     Public Function PackedRbc(bagNo As String) As Dictionary(Of String, String)
         Dim fields = Platelets(bagNo, "250")

@@ -72,9 +72,7 @@ Public Class SaveTests
         Assert.Equal({"CB1" & id, "CB2" & id}, editing.Values("hidBagNo"))
         Assert.Equal("130", editing.Value("hidTotalBloodUtrilized"))
         editing.Post("ctl02$imgEdit")
-        editing.Post("imgAdd", New Dictionary(Of String, String) From {
-            {"txtComponentBloodVolume", "75"}, {"txtComponentBagNo", "CB2" & id}, {"txtBloodPer", "17"},
-            {"txtComponentExpiryDate", Date.Today.AddDays(5).ToString("dd/MM/yyyy")}})
+        editing.Post("imgAdd", Rows.EditedPlatelets("CB2" & id, "75", "17"))
         Assert.Empty(editing.Errors())
         editing.Post("ctl01$imgDelete")
         editing.Post("imgAdd", Rows.Platelets("CB3" & id, "80"))
