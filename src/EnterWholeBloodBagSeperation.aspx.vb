@@ -549,6 +549,7 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
                 cmdEventArgs = New System.Web.UI.WebControls.CommandEventArgs(imgpostback.CommandName, imgpostback.CommandArgument)
                 repeaterevents = New System.Web.UI.WebControls.RepeaterCommandEventArgs(rptItemSelection.Controls(rptItemSelection.Controls.Count - 1), imgpostback, cmdEventArgs)
                 rptItemSelection_ItemCommand(imgpostback, repeaterevents)
+                If Me.ViewState("Added") <> "Y" Then Exit Sub
             End If
 
             If validateMandatoryData() = True Then

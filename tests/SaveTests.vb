@@ -47,7 +47,10 @@ Public Class SaveTests
             Assert.Equal({c.Item2}, form.Errors())
         Next
         form.Post("imgAdd", Rows.Platelets("CB1" & id))
-        form.Post("btnRegistration", New Dictionary(Of String, String) From {{"ChkInfections$0", "HBV"}})
+        form.Post("btnRegistration", Rows.Platelets("CB1" & id))
+        Assert.Equal({"Component already added"}, form.Errors())
+        Assert.Equal(0, SavedRows(id).Rows.Count)
+        form.Post("btnRegistration", New Dictionary(Of String, String) From {{"ChkInfections$0", "HBV"}, {"txtComponentName", ""}})
         Assert.Equal({"Sorry, Unable to save...Something went wrong "}, form.Errors())
         Assert.Equal(0, SavedRows(id).Rows.Count)
 
