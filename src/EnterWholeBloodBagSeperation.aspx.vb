@@ -385,6 +385,7 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
                             RunScript("$('#rptItemSelection_txtTypeName').addClass('Mandatory');$('#rptItemSelection_txtTypeName').removeAttr('disabled');", True)
                             RunScript("$('#rptItemSelection_txtTypeName').attr('placeholder', 'Type');$('#rptItemSelection_txtTypeName').css('color', 'black');", True)
                         End If
+                        BloodBagValidation()
                         Exit Sub
                     End If
 

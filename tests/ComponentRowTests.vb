@@ -40,6 +40,7 @@ Public Class ComponentRowTests
             fields(c.Item1(0)) = c.Item1(1)
             form.Post("imgAdd", fields)
             Assert.Equal({c.Item2}, form.Errors())
+            Assert.Contains("$('input[id*=txtComponentBagNo]').removeAttr('disabled');", form.Html)
         Next
         Dim rbc = Rows.PackedRbc("CB2" & id)
         rbc("txtTypeName") = ""
