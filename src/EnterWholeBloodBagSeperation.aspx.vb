@@ -158,6 +158,8 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
             loadBloodInfections()
             BloodBagValidation()
         Catch ex As Exception
+            RunScript("ShowError('Warning','" & System.Web.HttpUtility.JavaScriptStringEncode(ex.Message) & "');")
+            RunScript("$('#btnRegClose').click();", True)
             Dim objGenFunction As GenFunction = New GenFunction
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name _
                                         & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
