@@ -1,4 +1,4 @@
-' Issue 3, jobs 1 to 4 and 7: the component grid of the form, driven by postbacks of the running site.
+' The component grid of the form, driven by postbacks of the running site.
 Public Class ComponentRowTests
 
     <Fact>

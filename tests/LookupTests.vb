@@ -1,4 +1,4 @@
-' Issue 4: the handler that answers the footer's pickers from the database.
+' The handler that answers the footer's pickers from the database.
 Public Class LookupTests
 
     <Theory>

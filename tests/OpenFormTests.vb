@@ -1,4 +1,4 @@
-' Issue 2: the form opened for a whole-blood bag that waits for separation.
+' The form opened for a whole-blood bag that waits for separation.
 Public Class OpenFormTests
 
     <Fact>

@@ -1,4 +1,4 @@
-' Issue 3, jobs 5, 6 and 8: saving a separation, opening it again for editing, and the log of a failed load.
+' Saving a separation, opening it again for editing, and the log of a failed load.
 Public Class SaveTests
 
     Private Shared Function SavedRows(id As String) As DataTable
