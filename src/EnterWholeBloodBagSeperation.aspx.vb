@@ -53,10 +53,7 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
             Dim dtHeader = New DataTable
             Dim dtDetails = New DataTable
             Dim GF As New GenFunction
-            Dim dtpResult = New DataTable
             Dim strStockID = ""
-            Dim dtmBleedingDate As Date = Nothing
-            Dim strbagno = ""
 
             If Request("processcode").Trim.Length > 0 Then
                 txtStockID.Value = Request("processcode")
@@ -65,8 +62,8 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
 
             If Not Request("bagno") Is Nothing Then
                 If Request("bagno").Trim.Length > 0 Then
-                    hidWholeBloodBagNo.Value = Request("bagno").Trim.ToString
-                    txtWholeBloodBagNo.Value = Request("bagno").Trim.ToString
+                    hidWholeBloodBagNo.Value = Request("bagno").Trim
+                    txtWholeBloodBagNo.Value = Request("bagno").Trim
                 End If
             End If
 
@@ -80,14 +77,13 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
                 Dim dvBloodBags = New DataView
                 dvBloodBags = dtBulkSeperateBlood.DefaultView
                 If Request("LoadingForEditing").Trim.ToLower = "yes" Then
-                    dvBloodBags.RowFilter = "MasterBag='" & Request("bagno").Trim.ToString & "'"
+                    dvBloodBags.RowFilter = "MasterBag='" & Request("bagno").Trim & "'"
                 Else
-                    dvBloodBags.RowFilter = "StockID='" & Request("processcode").Trim.ToString & "' and BagNo='" & Request("bagno").Trim.ToString & "'"
+                    dvBloodBags.RowFilter = "StockID='" & Request("processcode").Trim & "' and BagNo='" & Request("bagno").Trim & "'"
                 End If
 
                 Dim ExpiryDaysOfWB = 0
                 ExpiryDaysOfWB = objBloodBankBLL.GetWholeBloodExpiryDateDays(dvBloodBags(0).Item("BloodGroupName"), Trim(Session("HoCode")))
-                Dim strExpiryDate As String = ""
                 Dim dtExpirySeconds As Date = Nothing
 
                 strStockID = dvBloodBags(0).Item("StockID")
@@ -98,8 +94,7 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
                 txtRack.Value = IIf(IsDBNull(dvBloodBags(0).Item("Rack")), "", dvBloodBags(0).Item("Rack"))
                 txtBloodVolume.Value = Math.Round(dvBloodBags(0).Item("Volume"), 0)
 
-                strExpiryDate = Date.Parse(dvBloodBags(0).Item("BleededDate")).AddDays(ExpiryDaysOfWB)
-                dtExpirySeconds = strExpiryDate
+                dtExpirySeconds = Date.Parse(dvBloodBags(0).Item("BleededDate")).AddDays(ExpiryDaysOfWB)
                 txtExpiryDate.Value = GF.GetDateString(dtExpirySeconds, "dd/MM/yyyy")
 
                 dtExpirySeconds = Date.Today
@@ -107,8 +102,8 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
 
             End If
 
-            If Request("EditVal").ToString.Trim.Length > 0 Then
-                hidEditval.Value = Request("EditVal").ToString.Trim
+            If Request("EditVal").Trim.Length > 0 Then
+                hidEditval.Value = Request("EditVal").Trim
             Else
                 hidEditval.Value = ""
             End If
@@ -197,9 +192,8 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
 
     Protected Sub btnUpdateExpiryDate_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnUpdateExpiryDate.ServerClick
 
-        Dim str As String = String.Format("{0}", txtProcessedDate.Value.Trim)
         Dim enGB As System.Globalization.DateTimeFormatInfo = System.Globalization.CultureInfo.CreateSpecificCulture("en-GB").DateTimeFormat
-        Dim formattedDateGB As Date = Convert.ToDateTime(str, enGB)
+        Dim formattedDateGB As Date = Convert.ToDateTime(txtProcessedDate.Value.Trim, enGB)
         Dim strExpiryDate As Date = Nothing
 
         Dim ExpityDaysOfComponent As Integer
@@ -577,7 +571,6 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
                 Dim BloodComponentSeperationObj As New BloodBankComponentSeperationHEADERDto
                 Dim BloodComponentSeperationDetailsObjList As New List(Of BloodBankComponentSeperationDETAILDto)
                 Dim GF As New GenFunction
-                Dim dtResult As New DataTable
                 Dim dtProcessedDate As Date = Nothing
 
                 If txtProcessedDate.Value <> "" Then
@@ -619,7 +612,7 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
                         BloodComponentSeperationDetailsObj.Rack = CType(.Items(j).FindControl("hidRackCode"), HtmlControls.HtmlInputHidden).Value
                         BloodComponentSeperationDetailsObj.SegmentNo = CType(.Items(j).FindControl("hidSegmentNo"), HtmlControls.HtmlInputHidden).Value
                         BloodComponentSeperationDetailsObj.BloodGroup = Trim(hidWholeBloodGroup.Value)
-                        GF.ConvertToDate(txtBleededDate.Value.ToString.Trim(), BloodComponentSeperationDetailsObj.BleededDate, "dd/MM/yyyy")
+                        GF.ConvertToDate(txtBleededDate.Value.Trim(), BloodComponentSeperationDetailsObj.BleededDate, "dd/MM/yyyy")
                         BloodComponentSeperationDetailsObjList.Add(BloodComponentSeperationDetailsObj)
                     Next
                 End With
