@@ -84,21 +84,21 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
 
                 Dim ExpiryDaysOfWB = 0
                 ExpiryDaysOfWB = objBloodBankBLL.GetWholeBloodExpiryDateDays(dvBloodBags(0).Item("BloodGroupName"), Trim(Session("HoCode")))
-                Dim dtExpirySeconds As Date = Nothing
+                Dim dtmDate As Date = Nothing
 
                 strStockID = dvBloodBags(0).Item("StockID")
 
-                GF.ConvertToDate(dvBloodBags(0).Item("BleededDate"), dtExpirySeconds, "dd/MM/yyyy")
+                GF.ConvertToDate(dvBloodBags(0).Item("BleededDate"), dtmDate, "dd/MM/yyyy")
                 txtBleededDate.Value = GF.GetDateString(dvBloodBags(0).Item("BleededDate"), "dd/MM/yyyy")
                 hidWholeBloodGroup.Value = dvBloodBags(0).Item("BloodGroupCode")
                 txtRack.Value = IIf(IsDBNull(dvBloodBags(0).Item("Rack")), "", dvBloodBags(0).Item("Rack"))
                 txtBloodVolume.Value = Math.Round(dvBloodBags(0).Item("Volume"), 0)
 
-                dtExpirySeconds = Date.Parse(dvBloodBags(0).Item("BleededDate")).AddDays(ExpiryDaysOfWB)
-                txtExpiryDate.Value = GF.GetDateString(dtExpirySeconds, "dd/MM/yyyy")
+                dtmDate = Date.Parse(dvBloodBags(0).Item("BleededDate")).AddDays(ExpiryDaysOfWB)
+                txtExpiryDate.Value = GF.GetDateString(dtmDate, "dd/MM/yyyy")
 
-                dtExpirySeconds = Date.Today
-                txtProcessedDate.Value = GF.GetDateString(dtExpirySeconds, "dd/MM/yyyy")
+                dtmDate = Date.Today
+                txtProcessedDate.Value = GF.GetDateString(dtmDate, "dd/MM/yyyy")
 
             End If
 
@@ -194,7 +194,7 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
 
         Dim enGB As System.Globalization.DateTimeFormatInfo = System.Globalization.CultureInfo.CreateSpecificCulture("en-GB").DateTimeFormat
         Dim formattedDateGB As Date = Convert.ToDateTime(txtProcessedDate.Value.Trim, enGB)
-        Dim strExpiryDate As Date = Nothing
+        Dim dtmExpiryDate As Date = Nothing
 
         Dim ExpityDaysOfComponent As Integer
 
@@ -206,20 +206,20 @@ Partial Class BloodBank_EnterWholeBloodBagSeperation
         Dim ExpiryDays As Integer = Val(CType(RepeaterItem.FindControl("hidExpiryDayVal"), HtmlControls.HtmlInputHidden).Value)
 
         If ComponentLength > 0 And ExpiryDateLength > 0 And ExpiryDays > 0 Then
-            strExpiryDate = formattedDateGB.AddDays(Val(CType(RepeaterItem.FindControl("hidExpiryDayVal"), HtmlControls.HtmlInputHidden).Value))
+            dtmExpiryDate = formattedDateGB.AddDays(Val(CType(RepeaterItem.FindControl("hidExpiryDayVal"), HtmlControls.HtmlInputHidden).Value))
 
-            CType(RepeaterItem.FindControl("txtComponentExpiryDate"), WebControls.TextBox).Text = GF.GetDateString(strExpiryDate, "dd/MM/yyyy")
+            CType(RepeaterItem.FindControl("txtComponentExpiryDate"), WebControls.TextBox).Text = GF.GetDateString(dtmExpiryDate, "dd/MM/yyyy")
         Else
             CType(RepeaterItem.FindControl("txtComponentExpiryDate"), WebControls.TextBox).Text = ""
         End If
         RepeaterItem = Nothing
         If rptItemSelection.Items.Count > 0 Then
             For i As Integer = 0 To rptItemSelection.Items.Count - 1
-                strExpiryDate = Nothing
+                dtmExpiryDate = Nothing
                 ExpityDaysOfComponent = CType(rptItemSelection.Items(i).FindControl("hidExpiryPeriodDays"), System.Web.UI.HtmlControls.HtmlInputHidden).Value
-                strExpiryDate = formattedDateGB.AddDays(ExpityDaysOfComponent)
-                CType(rptItemSelection.Items(i).FindControl("hidExpiryDate"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = GF.GetDateString(strExpiryDate, "dd/MM/yyyy")
-                CType(rptItemSelection.Items(i).FindControl("LBLexpiryDate"), System.Web.UI.WebControls.Label).Text = GF.GetDateString(strExpiryDate, "dd/MM/yyyy")
+                dtmExpiryDate = formattedDateGB.AddDays(ExpityDaysOfComponent)
+                CType(rptItemSelection.Items(i).FindControl("hidExpiryDate"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = GF.GetDateString(dtmExpiryDate, "dd/MM/yyyy")
+                CType(rptItemSelection.Items(i).FindControl("LBLexpiryDate"), System.Web.UI.WebControls.Label).Text = GF.GetDateString(dtmExpiryDate, "dd/MM/yyyy")
                 CType(rptItemSelection.Items(i).FindControl("hidExpiryPeriodDays"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = ExpityDaysOfComponent
             Next
         End If
